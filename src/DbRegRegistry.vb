@@ -81,7 +81,7 @@ Friend NotInheritable Class DbRegRegistry
     ''' registration code must match the product code and licensee.
     ''' </summary>
     Friend Shared Function IsCodeOK() As Boolean
-        Dim productCode As String = ProductCode
+        Dim productCode As String = DbRegRegistry.ProductCode
         Dim regCode As String = RegistrationCode
         Dim actCode As String = ActivationCode
         If String.IsNullOrEmpty(productCode) OrElse _
@@ -95,9 +95,9 @@ Friend NotInheritable Class DbRegRegistry
     Friend Shared Sub CopyRegInfo2x()
         ' Existing registration details are never overwritten.
         If Not String.IsNullOrEmpty(FirstName) Then Return
-        Dim s As String = UserKeyName
+        Dim s As String = GetKeyName
         Try
-            UserKeyName = "HKEY_CURRENT_USER\Software\Galtario\SaveToDB\2.0\Registration"
+            GetKeyName = "HKEY_CURRENT_USER\Software\Galtario\SaveToDB\2.0\Registration"
             Dim fn As String = FirstName
             If String.IsNullOrEmpty(fn) Then Return
             Dim ln As String = LastName
@@ -109,7 +109,7 @@ Friend NotInheritable Class DbRegRegistry
             Dim a As String = ActivationCode
             Dim r As String = RegistrationCode
             Dim userRole As Integer = Role
-            UserKeyName = s
+            GetKeyName = s
             ' Empty values are skipped because writing them would delete the value.
             If Not String.IsNullOrEmpty(fn) Then FirstName = fn
             If Not String.IsNullOrEmpty(ln) Then LastName = ln
@@ -122,9 +122,9 @@ Friend NotInheritable Class DbRegRegistry
             If Not String.IsNullOrEmpty(r) Then RegistrationCode = r
             Role = userRole
         Finally
-            ' Restoring the key in Finally keeps later writes from going to the wrong key after an
-            ' early return or an exception.
-            UserKeyName = s
+            ' Restoring the read key in Finally keeps later reads from going to the wrong key after
+            ' an early return or an exception.
+            GetKeyName = s
         End Try
     End Sub
 

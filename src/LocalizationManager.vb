@@ -423,7 +423,7 @@ Public NotInheritable Class LocalizationManager
 
     Public Shared Sub LoadRibbon(ribbon As Object)
         ' Translate Tabs
-        For Each tab In ribbon.Tabs
+        For Each tab As Object In ribbon.Tabs
             ApplyRibbon(ribbon.Name, tab, AddressOf ApplyRibbonLoad)
             For Each group In tab.Groups
                 ApplyRibbon(ribbon.Name, group, AddressOf ApplyRibbonLoad)
@@ -451,7 +451,7 @@ Public NotInheritable Class LocalizationManager
 
     Public Shared Sub SaveRibbon(ribbon As Object)
         ' Translate Tabs
-        For Each tab In ribbon.Tabs
+        For Each tab As Object In ribbon.Tabs
             ApplyRibbon(ribbon.Name, tab, AddressOf ApplyRibbonSave)
             For Each group In tab.Groups
                 ApplyRibbon(ribbon.Name, group, AddressOf ApplyRibbonSave)
