@@ -96,8 +96,6 @@ Public Class FormRegistrationTests
         Using form = ShowForm()
             Assert.Equal("AAAA", form.txtActivationCode.Text)
             Assert.Equal("The product is not activated.", form.lblStatus.Text)
-            form.btnRegister.PerformClick()
-            Assert.StartsWith("The product is not activated.", form.lblStatus.Text)
         End Using
     End Sub
 

@@ -58,4 +58,79 @@ Public Class LocalizationManagerTests
         Assert.Equal("Open", open.Label)
     End Sub
 
+    <Fact>
+    Public Sub LoadTakesTheCultureFileBeforeTheLanguageFile()
+        File.WriteAllLines(Path.Combine(_Folder, "Test-fr-CA.txt"), {"String.Hello=Allo\r\nToi", ";String.Note=x", "no separator"})
+        File.WriteAllLines(Path.Combine(_Folder, "Test-fr.txt"), {"String.Hello=Bonjour"})
+        LocalizationManager.Load("Test-", New CultureInfo("fr-CA"))
+        Assert.Equal("Allo" & vbCrLf & "Toi", LocalizationManager.GetString("Hello"))
+        Assert.Null(LocalizationManager.GetValue(";String.Note"))
+        LocalizationManager.Load("Test-", New CultureInfo("fr-FR"))
+        Assert.Equal("Bonjour", LocalizationManager.GetString("Hello"))
+        Assert.Equal(New CultureInfo("fr-FR"), LocalizationManager.CultureInfo)
+    End Sub
+
+    <Fact>
+    Public Sub GetStringFallsBackToTheNameAndFormatsItsArguments()
+        LocalizationManager.AddString("TestGreeting", "Hello {0}")
+        LocalizationManager.AddString("TestGreeting", "Hi {0}")
+        LocalizationManager.AddString("TestBroken", "Hello {x}")
+        Assert.Equal("TestUnknown", LocalizationManager.GetString("TestUnknown"))
+        Assert.Equal("Hello Ada", LocalizationManager.GetString("TestGreeting", "Ada"))
+        Assert.Equal("Hello {x}", LocalizationManager.GetString("TestBroken", "Ada"))
+    End Sub
+
+    <Fact>
+    Public Sub LoadFormTranslatesAndALanguageWithoutFileRestoresTheTexts()
+        File.WriteAllLines(Path.Combine(_Folder, "Test-es.txt"), {"FormRegistration.btnRegister.Text=Registrar", "FormRegistration.FormRegistration.Text=Registro"})
+        Using form As New FormRegistration()
+            LocalizationManager.Load("Test-", New CultureInfo("es-ES"))
+            LocalizationManager.Load(form)
+            Assert.Equal("Registrar", form.btnRegister.Text)
+            Assert.Equal("Registro", form.Text)
+            Assert.Equal("Close", form.btnClose.Text)
+            LocalizationManager.Load("Test-", New CultureInfo("it-IT"))
+            LocalizationManager.Load(form)
+            Assert.Equal("Register", form.btnRegister.Text)
+            Assert.Equal("Product Registration", form.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AvailableInterfaceCulturesListsTheFilesLanguagesAndEnglish()
+        File.WriteAllText(Path.Combine(_Folder, "Test-fr.txt"), "")
+        File.WriteAllText(Path.Combine(_Folder, "Other-de.txt"), "")
+        Dim names As List(Of String) = LocalizationManager.AvailableInterfaceCultures("Test-").Select(Function(c) c.Name).ToList()
+        Assert.Contains("fr", names)
+        Assert.Contains("en", names)
+        Assert.DoesNotContain("de", names)
+    End Sub
+
+    Private Const RibbonXml As String = "<?xml version=""1.0""?><customUI><ribbon><tabs>" &
+        "<tab id=""x:tabMain"" label=""Main""><group id=""grpData"" label=""Data"">" &
+        "<button id=""btnSave"" label=""Save"" screentip=""Saves""/><button id=""btnSaveAs"" label=""Save""/>" &
+        "</group></tab></tabs></ribbon></customUI>"
+
+    <Fact>
+    Public Sub TranslateRibbonXmlTranslatesByIdAndByClone()
+        File.WriteAllLines(Path.Combine(_Folder, "Test-fr.txt"), {"Ribbon1.btnSave.Label=Enregistrer", "Ribbon1.tabMain.Label=""Accueil"""})
+        LocalizationManager.Load("Test-", New CultureInfo("fr-FR"))
+        Dim plain As String = LocalizationManager.TranslateRibbonXml("Ribbon1", RibbonXml)
+        Assert.Contains("<tab id=""x:tabMain"" label=""'Accueil'"">", plain)
+        Assert.Contains("<button id=""btnSave"" label=""Enregistrer"" screentip=""Saves"" />", plain)
+        Assert.Contains("<button id=""btnSaveAs"" label=""Save"" />", plain)
+        Dim clones As New Dictionary(Of String, String) From {{"btnSaveAs", "btnSave"}}
+        Dim cloned As String = LocalizationManager.TranslateRibbonXml("Ribbon1", RibbonXml, clones)
+        Assert.Contains("<button id=""btnSaveAs"" label=""Enregistrer"" />", cloned)
+        Assert.Throws(Of ArgumentNullException)(Function() LocalizationManager.TranslateRibbonXml("Ribbon1", ""))
+    End Sub
+
+    <Fact>
+    Public Sub SaveRibbonXmlTranslationRecordsTheTextsButNotTheClones()
+        LocalizationManager.SaveRibbonXmlTranslation("Ribbon1", RibbonXml, New Dictionary(Of String, String) From {{"btnSaveAs", "btnSave"}})
+        Assert.Equal("Saves", LocalizationManager.GetValue("Ribbon1.btnSave.screentip"))
+        Assert.Equal("Main", LocalizationManager.GetValue("Ribbon1.tabMain.label"))
+        Assert.Null(LocalizationManager.GetValue("Ribbon1.btnSaveAs.label"))
+    End Sub
+
 End Class

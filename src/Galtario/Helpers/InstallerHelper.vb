@@ -317,7 +317,7 @@ Namespace Galtario.Helpers
             Dim vars() As String = New String() {"%LOCALAPPDATA%", "%APPDATA%"}
             For i As Integer = 0 To vars.Length - 1
                 Dim item As String = vars(i)
-                If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable(item)) Then
+                If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable(item.Trim("%"c))) Then
                     Return item
                 End If
             Next i
