@@ -78,7 +78,7 @@ Public Class CommandLineParser
     Public Shared Function UnquoteParameter(ByVal value As String) As String
         If String.IsNullOrEmpty(value) Then Return value
         ' Only a value quoted at both ends loses its outer quotes. Inner quotes stay.
-        If value.StartsWith("""", StringComparison.Ordinal) _
+        If value.Length > 1 And value.StartsWith("""", StringComparison.Ordinal) _
            And value.EndsWith("""", StringComparison.Ordinal) Then
             Return value.Substring(1, value.Length - 2)
         End If

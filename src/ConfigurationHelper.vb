@@ -211,11 +211,12 @@ Friend NotInheritable Class ConfigurationHelper
                 Return defaultValue
             Else
                 ' Invariant culture keeps the result the same on every machine. A value outside
-                ' Int32 range, such as "3000000000", raises OverflowException, which is not caught
-                ' here.
+                ' Int32 range, such as "3000000000", gives the default.
                 Return Convert.ToInt32(element.Value, CultureInfo.InvariantCulture)
             End If
         Catch ex As FormatException
+            Return defaultValue
+        Catch ex As OverflowException
             Return defaultValue
         End Try
     End Function

@@ -173,7 +173,7 @@ Public NotInheritable Class LocalizationManager
             File.WriteAllLines(filename,
                                thefile,
                                Encoding.UTF8)
-        Catch ex As IOException
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
             ' Registers the default text of this message so later saved files include it.
             AddString("SaveLanguageFileError", "It is an error due the saving of the language file\r\n{0}")
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "SaveLanguageFile")
@@ -261,7 +261,7 @@ Public NotInheritable Class LocalizationManager
         ' The second pass descends into children. Menus and tool strips keep them in Items or
         ' DropDownItems, everything else in Controls.
         Select Case control.GetType.ToString
-            Case "System.Windows.Forms.MenuStrip", "System.Windows.Forms.ToolStrip"
+            Case "System.Windows.Forms.MenuStrip", "System.Windows.Forms.ToolStrip", "System.Windows.Forms.StatusStrip"
                 For Each menuItem In control.Items
                     ApplyForm(formName, menuItem, func)
                 Next
@@ -273,6 +273,8 @@ Public NotInheritable Class LocalizationManager
                  "System.Windows.Forms.ToolStripComboBox"
                 ' nop
             Case Else
+                ' Tool strip items of the types not listed above have no Controls collection.
+                If TypeOf control Is ToolStripItem Then Return
                 For Each obj In control.Controls
                     ApplyForm(formName, obj, func)
                 Next
@@ -488,6 +490,8 @@ Public NotInheritable Class LocalizationManager
     End Function
 
     Private Shared Sub TranslateNode(root As Xml.XmlNode)
+        ' Comments and text nodes have no attributes.
+        If root.Attributes Is Nothing Then Return
         Dim attributeNode = root.Attributes("id")
         If attributeNode Is Nothing Then
             attributeNode = root.Attributes("idQ")
@@ -568,6 +572,8 @@ Public NotInheritable Class LocalizationManager
 
     Private Shared Sub SaveNodeTranslation(ribbonName As String, root As Xml.XmlNode, cloneIDList As IDictionary(Of String, String))
 
+        ' Comments and text nodes have no attributes.
+        If root.Attributes Is Nothing Then Return
         Dim attributeNode = root.Attributes("id")
         If attributeNode Is Nothing Then
             attributeNode = root.Attributes("idQ")

@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.IO
+Imports System.Windows.Forms
 Imports Microsoft.Office.Tools.Ribbon
 Imports Xunit
 
@@ -96,6 +97,43 @@ Public Class LocalizationManagerTests
         End Using
     End Sub
 
+    ''' <summary>Runs the action, closing each message box that it shows; returns how many there were.</summary>
+    Private Shared Function CloseMessageBoxes(ByVal action As Action) As Integer
+        Dim closed As Integer = 0
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each box As Form In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                           box.Close()
+                                           closed += 1
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+        Return closed
+    End Function
+
+    <Fact>
+    Public Sub LoadFormTranslatesTheStatusBarAndPassesOverOtherToolStripItems()
+        File.WriteAllLines(Path.Combine(_Folder, "Test-es.txt"), {"FormRegistration.lblReady.Text=Listo"})
+        Dim ready As New ToolStripStatusLabel("Ready") With {.Name = "lblReady"}
+        Using form As New FormRegistration()
+            form.Controls.Add(New ToolStrip(New ToolStripLabel("Label")))
+            form.Controls.Add(New StatusStrip())
+            CType(form.Controls(form.Controls.Count - 1), StatusStrip).Items.Add(ready)
+            LocalizationManager.Load("Test-", New CultureInfo("es-ES"))
+            CloseMessageBoxes(Sub() LocalizationManager.Load(form))
+            Assert.Equal("Listo", ready.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveShowsAMessageWhenTheFileCannotBeWritten()
+        LocalizationManager.Load("none-", New CultureInfo("de-DE"))
+        Directory.CreateDirectory(Path.Combine(_Folder, "de_new.txt"))
+        Assert.Equal(1, CloseMessageBoxes(Sub() LocalizationManager.Save()))
+    End Sub
+
     <Fact>
     Public Sub AvailableInterfaceCulturesListsTheFilesLanguagesAndEnglish()
         File.WriteAllText(Path.Combine(_Folder, "Test-fr.txt"), "")
@@ -106,7 +144,8 @@ Public Class LocalizationManagerTests
         Assert.DoesNotContain("de", names)
     End Sub
 
-    Private Const RibbonXml As String = "<?xml version=""1.0""?><customUI><ribbon><tabs>" &
+    ' The comment below the root is passed over.
+    Private Const RibbonXml As String = "<?xml version=""1.0""?><customUI><!-- tabs --><ribbon><tabs>" &
         "<tab id=""x:tabMain"" label=""Main""><group id=""grpData"" label=""Data"">" &
         "<button id=""btnSave"" label=""Save"" screentip=""Saves""/><button id=""btnSaveAs"" label=""Save""/>" &
         "</group></tab></tabs></ribbon></customUI>"
