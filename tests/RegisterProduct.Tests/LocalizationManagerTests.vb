@@ -117,10 +117,11 @@ Public Class LocalizationManagerTests
     Public Sub LoadFormTranslatesTheStatusBarAndPassesOverOtherToolStripItems()
         File.WriteAllLines(Path.Combine(_Folder, "Test-es.txt"), {"FormRegistration.lblReady.Text=Listo"})
         Dim ready As New ToolStripStatusLabel("Ready") With {.Name = "lblReady"}
+        Dim statusBar As New StatusStrip()
+        statusBar.Items.Add(ready)
         Using form As New FormRegistration()
             form.Controls.Add(New ToolStrip(New ToolStripLabel("Label")))
-            form.Controls.Add(New StatusStrip())
-            CType(form.Controls(form.Controls.Count - 1), StatusStrip).Items.Add(ready)
+            form.Controls.Add(statusBar)
             LocalizationManager.Load("Test-", New CultureInfo("es-ES"))
             CloseMessageBoxes(Sub() LocalizationManager.Load(form))
             Assert.Equal("Listo", ready.Text)
