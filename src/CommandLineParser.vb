@@ -17,7 +17,7 @@ Public Class CommandLineParser
 
     Public ReadOnly Property Parameters() As Generic.IList(Of String)
         Get
-            Return DirectCast(_Parameters, Generic.IList(Of String))
+            Return _Parameters
         End Get
     End Property
 
