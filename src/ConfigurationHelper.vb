@@ -255,16 +255,16 @@ Friend NotInheritable Class ConfigurationHelper
             If element Is Nothing OrElse element.Value Is Nothing Then
                 Return defaultValue
             End If
-            Dim result1 As TimeSpan
+            Dim interval As TimeSpan
             ' "01:30" gives 1 hour 30 minutes, and "1.02:00:00" gives 1 day 2 hours.
-            If TimeSpan.TryParse(element.Value, CultureInfo.InvariantCulture, result1) Then
-                Return result1
+            If TimeSpan.TryParse(element.Value, CultureInfo.InvariantCulture, interval) Then
+                Return interval
             End If
-            Dim result2 As DateTime
+            Dim clockTime As DateTime
             ' Clock text that TimeSpan rejects, such as "2:30 PM", parses as a time of day, giving
             ' 14:30. Any date part is dropped.
-            If DateTime.TryParse(element.Value, CultureInfo.InvariantCulture, DateTimeStyles.None, result2) Then
-                Return result2.TimeOfDay
+            If DateTime.TryParse(element.Value, CultureInfo.InvariantCulture, DateTimeStyles.None, clockTime) Then
+                Return clockTime.TimeOfDay
             End If
             Return defaultValue
         Catch ex As FormatException
@@ -296,8 +296,7 @@ Friend NotInheritable Class ConfigurationHelper
         ' The folder is the working directory, not the program's folder. They differ when the
         ' program is started from elsewhere. RestartAsAdmin passes this same directory to the
         ' elevated process.
-        Dim config_file As String = Path.Combine(Environment.CurrentDirectory, Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly.Location) & ".config")
-        Return config_file
+        Return Path.Combine(Environment.CurrentDirectory, Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly.Location) & ".config")
     End Function
     ''' <summary>
     ''' Gets the Configuration File pathname.
@@ -306,8 +305,7 @@ Friend NotInheritable Class ConfigurationHelper
     Friend Shared Function GetConfigurationFileName() As String
         ' This uses Location, not CodeBase as GetAssemblyConfiguration does. With shadow copying,
         ' Location points at the cached copy.
-        Dim config_file As String = System.Reflection.Assembly.GetExecutingAssembly.Location & ".config"
-        Return config_file
+        Return System.Reflection.Assembly.GetExecutingAssembly.Location & ".config"
     End Function
     ''' <summary>
     ''' Gets the User Configuration File pathname.
@@ -318,7 +316,6 @@ Friend NotInheritable Class ConfigurationHelper
     Friend Shared Function GetUserConfigurationFileName(ByVal appRoot As String) As String
         ' The appRoot is joined to the file name with no separator, so it must end in a backslash.
         ' "MyAppFolder\" gives "%LOCALAPPDATA%\MyAppFolder\Tool.exe.config".
-        Dim user_config_file As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & appRoot & Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly.Location) & ".config"
-        Return user_config_file
+        Return Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & appRoot & Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly.Location) & ".config"
     End Function
 End Class
