@@ -196,11 +196,9 @@ Namespace Galtario.Helpers
                 Case "x86"
                     sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
                     srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
-                    Exit Select
                 Case "x64"
                     sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
                     srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
-                    Exit Select
                 Case Else
                     sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
                     srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
@@ -208,7 +206,6 @@ Namespace Galtario.Helpers
                         sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
                         srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
                     End If
-                    Exit Select
             End Select
             Dim workingDirectory As String = Path.GetDirectoryName(filename)
             Dim addInName As String = Path.GetFileNameWithoutExtension(filename)
@@ -246,7 +243,7 @@ Namespace Galtario.Helpers
             Return GetRegasm86().Replace("\Framework\", "\Framework64\")
         End Function
         Friend Shared Function GetPlatformName() As String
-            Dim asm As Reflection.[Assembly] = Reflection.Assembly.GetExecutingAssembly()
+            Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
             Return GetPlatformName(asm)
         End Function
         ''' <summary>
@@ -254,12 +251,12 @@ Namespace Galtario.Helpers
         ''' AnyCPU and other machine types give Nothing, which callers treat as "register for both
         ''' bitnesses".
         ''' </summary>
-        Friend Shared Function GetPlatformName(asm As Reflection.[Assembly]) As String
+        Friend Shared Function GetPlatformName(asm As Reflection.Assembly) As String
             Dim image As Reflection.ImageFileMachine
-            Dim module1 As [Module] = asm.ManifestModule
+            Dim manifestModule As [Module] = asm.ManifestModule
             Dim pe As Reflection.PortableExecutableKinds
 
-            module1.GetPEKind(pe, image)
+            manifestModule.GetPEKind(pe, image)
 
             If (pe And PortableExecutableKinds.Required32Bit) <> 0 AndAlso _
                 image = ImageFileMachine.I386 Then
@@ -277,7 +274,7 @@ Namespace Galtario.Helpers
         ''' </summary>
         ''' <param name="dic">Dictionary to serialize.</param>
         ''' <returns>String</returns>
-        Friend Shared Function GetAsText(dic As Collections.Specialized.StringDictionary) As [String]
+        Friend Shared Function GetAsText(dic As Collections.Specialized.StringDictionary) As String
             Dim sb As StringBuilder = New StringBuilder()
             Dim s As String
             For Each s In dic.Keys
