@@ -180,31 +180,31 @@ Namespace Galtario.Helpers
         Public Shared Function CreateRegasmCmd(ByRef message As String) As Boolean
             Dim uri As New Uri(Assembly.GetExecutingAssembly().CodeBase)
             Dim filename As String = uri.LocalPath
-            Dim sr As StringBuilder = New StringBuilder()
-            sr.AppendLine("@echo off")
-            sr.AppendLine()
+            Dim registerScript As StringBuilder = New StringBuilder()
+            registerScript.AppendLine("@echo off")
+            registerScript.AppendLine()
             'Use variable so each line is not too long
-            sr.Append("set asm=")
-            sr.AppendLine(filename)
-            sr.AppendLine()
+            registerScript.Append("set asm=")
+            registerScript.AppendLine(filename)
+            registerScript.AppendLine()
 
             ' Copied before any command is added, so both scripts share "@echo off" and the asm
             ' variable but get different RegAsm lines.
-            Dim srUnregister As StringBuilder = New StringBuilder(sr.ToString())
+            Dim unregisterScript As StringBuilder = New StringBuilder(registerScript.ToString())
 
             Select Case GetPlatformName()
                 Case "x86"
-                    sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
-                    srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
+                    registerScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
+                    unregisterScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
                 Case "x64"
-                    sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
-                    srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
+                    registerScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
+                    unregisterScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
                 Case Else
-                    sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
-                    srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
+                    registerScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm86(), vbCrLf)
+                    unregisterScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm86(), vbCrLf)
                     If Environment.Is64BitOperatingSystem Then
-                        sr.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
-                        srUnregister.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
+                        registerScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /codebase{1}", GetRegasm64(), vbCrLf)
+                        unregisterScript.AppendFormat(CultureInfo.InvariantCulture, """{0}"" ""%asm%"" /unregister{1}", GetRegasm64(), vbCrLf)
                     End If
             End Select
             Dim workingDirectory As String = Path.GetDirectoryName(filename)
@@ -212,8 +212,8 @@ Namespace Galtario.Helpers
             Try
                 ' For MyAddIn.dll this writes RegisterMyAddIn.cmd and UnregisterMyAddIn.cmd next
                 ' to the assembly. If the first write fails, the second is not attempted.
-                File.WriteAllText(String.Format(CultureInfo.InvariantCulture, "{0}\Register{1}.cmd", workingDirectory, addInName), sr.ToString())
-                File.WriteAllText(String.Format(CultureInfo.InvariantCulture, "{0}\Unregister{1}.cmd", workingDirectory, addInName), srUnregister.ToString())
+                File.WriteAllText(String.Format(CultureInfo.InvariantCulture, "{0}\Register{1}.cmd", workingDirectory, addInName), registerScript.ToString())
+                File.WriteAllText(String.Format(CultureInfo.InvariantCulture, "{0}\Unregister{1}.cmd", workingDirectory, addInName), unregisterScript.ToString())
 
                 Return True
             Catch ex As ArgumentException
