@@ -146,13 +146,13 @@ Public NotInheritable Class LocalizationManager
 
     Public Shared Sub Save()
         Dim thefile As New List(Of String)
-        For Each kvp2 As KeyValuePair(Of String, String) In dicLoaded
+        For Each kvp As KeyValuePair(Of String, String) In dicLoaded
             ' CrLf is replaced before lone Cr and Lf, so a Windows line break becomes one "\r\n"
             ' escape and not two.
-            If Not String.IsNullOrEmpty(kvp2.Value) Then thefile.Add(String.Format(CultureInfo.InvariantCulture,
+            If Not String.IsNullOrEmpty(kvp.Value) Then thefile.Add(String.Format(CultureInfo.InvariantCulture,
                                                                                    "{0}={1}",
-                                                                                   kvp2.Key,
-                        kvp2.Value.Replace(ControlChars.CrLf, "\r\n").Replace(ControlChars.Cr, "\r\n").Replace(ControlChars.Lf, "\r\n")))
+                                                                                   kvp.Key,
+                        kvp.Value.Replace(ControlChars.CrLf, "\r\n").Replace(ControlChars.Cr, "\r\n").Replace(ControlChars.Lf, "\r\n")))
         Next
         For Each kvp As KeyValuePair(Of String, String) In dicDefault
             ' Defaults are written only for keys with no translation, so the new file lists each
